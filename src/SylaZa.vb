@@ -33,6 +33,7 @@ Public Class SylaZa
         ' Must run before the loop: getPosVersion also sets baseDbName, which updateStatus uses
         ' for the notification insert.
         curr_version = Me.getPosVersion(baseProduct)
+        If curr_version = "" Then Exit Sub
 
         If dt.Rows.Count > 0 Then
             For Each dr As DataRow In dt.Rows
@@ -46,12 +47,12 @@ Public Class SylaZa
                     updateversion = CStr(Convert.ToDouble(dr("NPU_UPDATE_EXE_VERSION").ToString()))
                 End If
 
-                ' Compared as numbers, so "7.10" and "7.1" count as the same version.
-                If Convert.ToDouble(updateversion) = Convert.ToDouble(curr_version) Then
+                ' Version needs two parts, hence ".0".
+                If New Version(updateversion & ".0") = New Version(curr_version & ".0") Then
                     ' Only the newer case stays 'P'. Equal or older patches are closed with 'C',
                     ' so getPatchDetails never returns them.
                     updateStatus(dr("NPU_CODE").ToString(), "7", "C", "Patch already applied")
-                ElseIf Convert.ToDouble(updateversion) > Convert.ToDouble(curr_version) Then
+                ElseIf New Version(updateversion & ".0") > New Version(curr_version & ".0") Then
                     updateStatus(dr("NPU_CODE").ToString(), "2", "P", "New update info received")
                 Else
                     updateStatus(dr("NPU_CODE").ToString, "8", "C", "Patch lesser than current patch")

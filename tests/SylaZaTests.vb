@@ -48,7 +48,7 @@ Public Class SylaZaTests
 
     <Fact>
     Public Sub processPatchComparesEachEditionsVersion()
-        Shop(1, "insert into RayMedi..solbenia_product_config values('4.1');" & patches & "(1,1,'P','4.10','9'),(2,1,'P','4.2','0')").processPatch()
+        Shop(1, "insert into RayMedi..solbenia_product_config values('4.9');" & patches & "(1,1,'P','4.9','9'),(2,1,'P','4.10','0')").processPatch()
         Assert.Equal("1 C 7|2 P 2", Query(statuses))
         Assert.Equal("1|2", Query("select mnt_value from RayMedi..med_notify_trans"))
         Shop(5, "insert into RPOS7..MED_SHOP_MAST values('2.5',1);" & patches & "(1,1,'P','9','2.50'),(2,1,'P','1','2.6')").processPatch()
@@ -58,8 +58,9 @@ Public Class SylaZaTests
 
     <Fact>
     Public Sub processPatchLogsAnUnknownEditionAndNoPendingPatch()
-        Shop(2, patches & "(1,1,'C','7','1')").processPatch()
-        Assert.Equal("1 C ", Query(statuses))
-        Assert.Matches("Product name is invalid(.|\n)*No patch is pending", File.ReadAllText("Demo.log"))
+        Shop(2, "").processPatch()
+        Assert.Contains("Product name is invalid", File.ReadAllText("Demo.log"))
+        Shop(5, "insert into RPOS7..MED_SHOP_MAST values('2',1)").processPatch()
+        Assert.Contains("No patch is pending", File.ReadAllText("Demo.log"))
     End Sub
 End Class
