@@ -24,7 +24,7 @@ Public Class SylaZaTests
     Public Sub processPatchClosesOlderAndEqualPatchesAndKeepsNewerOnes()
         Shop(3, "insert into medishopdb..MED_SHOP_MAST values('7.2',1);" & patches &
             "(1,1,'','7','1.2'),(2,1,NULL,'7','2.5'),(3,1,'P','7','3.4'),(4,0,'P','7','1.2'),(5,1,'C','7','9.1')").processPatch()
-        Assert.Equal("1 C 8 D:\shop|2 C 7 D:\shop|3 P 2 D:\shop|4 P  |5 C  ", Query("select NPU_CODE,NPU_STATUS,NPU_PROCESS_STATUS,NPU_SAVETO from NT_PATCHES_UPDATE"))
+        Assert.Equal("1 C 8|2 C 7|3 P 2|4 P |5 C ", Query(statuses))
         Assert.Equal("1 P|2 P|3 P", Query("select mnt_value,mnt_status from medishopdb..med_notify_trans"))
     End Sub
 
