@@ -64,11 +64,11 @@ Public Class SylaZa
         End If
     End Sub
 
-    Public Sub updateStatus(ByVal npu_code As String, ByVal NPU_REMARKS As String, ByVal NPU_STATE As String, Optional ByVal NPU_PROCESS_REMARKS As String = "")
+    Public Sub updateStatus(ByVal npu_code As String, ByVal NPU_PROCESS_STATUS As String, ByVal NPU_STATE As String, Optional ByVal NPU_PROCESS_REMARKS As String = "")
         Dim qry_update_npu As String
         ' Quotes are doubled so the values stay inside the SQL literals. The DBPATH subquery
         ' expects shop_mast to hold one row.
-        qry_update_npu = "update NT_PATCHES_UPDATE set NPU_PROCESS_STATUS='" & Replace(NPU_REMARKS, "'", "''") & "',NPU_PROCESS_REMARKS ='" & Replace(NPU_PROCESS_REMARKS, "'", "''") & "',NPU_STATUS='" & Replace(NPU_STATE, "'", "''") & "',NPU_SAVETO = (select DBPATH from shop_mast) where npu_code='" & Replace(npu_code, "'", "''") & "'"
+        qry_update_npu = "update NT_PATCHES_UPDATE set NPU_PROCESS_STATUS='" & Replace(NPU_PROCESS_STATUS, "'", "''") & "',NPU_PROCESS_REMARKS ='" & Replace(NPU_PROCESS_REMARKS, "'", "''") & "',NPU_STATUS='" & Replace(NPU_STATE, "'", "''") & "',NPU_SAVETO = (select DBPATH from shop_mast) where npu_code='" & Replace(npu_code, "'", "''") & "'"
         objCn.ExecuteQry(qry_update_npu, True, Nothing, 30000)
 
         qry_update_npu = "insert into " & baseDbName & "..med_notify_trans (mnt_name ,mnt_value, mnt_status) values('NTERP!##!900444!##!NPU_CODE', '" & Replace(npu_code, "'", "''") & "','P')"
