@@ -4,7 +4,7 @@ Imports System.Data.SqlClient
 
 Public Class SylaZa
     Dim objCn As classConnection
-    Dim dt As New DataTable
+    Dim dt As DataTable
     Public Property baseDbName() As String
     Public Property baseProductPath() As String
     Public Property baseProduct() As String
