@@ -48,11 +48,12 @@ Public Class SylaZa
                 End If
 
                 ' Version needs two parts, hence ".0".
-                If New Version(updateversion & ".0") = New Version(curr_version & ".0") Then
+                Dim order As Integer = New Version(updateversion & ".0").CompareTo(New Version(curr_version & ".0"))
+                If order = 0 Then
                     ' Only the newer case stays 'P'. Equal or older patches are closed with 'C',
                     ' so getPatchDetails never returns them.
                     updateStatus(dr("NPU_CODE").ToString(), "7", "C", "Patch already applied")
-                ElseIf New Version(updateversion & ".0") > New Version(curr_version & ".0") Then
+                ElseIf order > 0 Then
                     updateStatus(dr("NPU_CODE").ToString(), "2", "P", "New update info received")
                 Else
                     updateStatus(dr("NPU_CODE").ToString, "8", "C", "Patch lesser than current patch")
